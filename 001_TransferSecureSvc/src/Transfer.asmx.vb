@@ -94,11 +94,11 @@ Public Class Transfer
         Dim att As DimeAttachment
         If NumAttachedFiles > 0 Then
             For Each att In HttpSoapContext.RequestContext.Attachments()
-                SaveAttachedFile(FileSystemPath & "\" & System.IO.Path.GetFileName(att.Id), att)
+                SaveAttachedFile(System.IO.Path.Combine(FileSystemPath, System.IO.Path.GetFileName(att.Id)), att)
             Next
         End If
         If OptionalMessage <> "" Then
-            SaveTextFile(FileSystemPath & "\OptionalContent.txt", OptionalMessage)
+            SaveTextFile(System.IO.Path.Combine(FileSystemPath, "OptionalContent.txt"), OptionalMessage)
         End If
 
         'return
