@@ -33,6 +33,10 @@ CONF
         /socket=tcp:127.0.0.1:9000 > $run/fastcgi.log 2>&1 &
     echo $! > $run/fastcgi.pid
     nginx -c $run/nginx.conf
+    for i in $(seq 60); do
+        curl -sf -o /dev/null http://localhost/wsattivazione/attivazione.asmx?wsdl && break
+        sleep 1
+    done
     ;;
 stop)
     nginx -c $run/nginx.conf -s stop
