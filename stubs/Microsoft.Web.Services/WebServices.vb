@@ -134,7 +134,7 @@ Namespace Microsoft.Web.Services
         End Function
 
         Public Overrides Function EndGetRequestStream(ByVal asyncResult As IAsyncResult) As Stream
-            Return CType(CType(asyncResult, System.Runtime.Remoting.Messaging.AsyncResult).AsyncDelegate, Func(Of Stream)).EndInvoke(asyncResult)
+            Return EndCall(Of Stream)(asyncResult)
         End Function
 
         Public Overrides Function BeginGetResponse(ByVal callback As AsyncCallback, ByVal state As Object) As IAsyncResult
@@ -142,7 +142,12 @@ Namespace Microsoft.Web.Services
         End Function
 
         Public Overrides Function EndGetResponse(ByVal asyncResult As IAsyncResult) As WebResponse
-            Return CType(CType(asyncResult, System.Runtime.Remoting.Messaging.AsyncResult).AsyncDelegate, Func(Of WebResponse)).EndInvoke(asyncResult)
+            Return EndCall(Of WebResponse)(asyncResult)
+        End Function
+
+        ' Ends a call begun with BeginInvoke on a Func(Of T).
+        Private Shared Function EndCall(Of T)(ByVal asyncResult As IAsyncResult) As T
+            Return CType(CType(asyncResult, System.Runtime.Remoting.Messaging.AsyncResult).AsyncDelegate, Func(Of T)).EndInvoke(asyncResult)
         End Function
     End Class
 
@@ -210,12 +215,11 @@ Namespace Microsoft.Web.Services
             names.AddNamespace("a", AttachmentsNs)
             names.AddNamespace("ds", XmlSecurity.SignedXml.XmlDsigNamespaceUrl)
             names.AddNamespace("xenc", XmlSecurity.EncryptedXml.XmlEncNamespaceUrl)
-            Dim settings As Specialized.NameValueCollection = CType(Configuration.ConfigurationManager.GetSection("microsoft.web.services"), Specialized.NameValueCollection)
 
             For Each element As XmlElement In document.SelectNodes("//xenc:EncryptedData", names).Cast(Of XmlElement)().ToList()
                 Dim data As New XmlSecurity.EncryptedData
                 data.LoadXml(element)
-                Dim provider As IDecryptionKeyProvider = CType(Activator.CreateInstance(Type.GetType(settings("decryptionKeyProvider"), True)), IDecryptionKeyProvider)
+                Dim provider As IDecryptionKeyProvider = CreateProvider(Of IDecryptionKeyProvider)("decryptionKeyProvider")
                 Dim key As DecryptionKey = provider.GetDecryptionKey(data.EncryptionMethod.KeyAlgorithm, data.KeyInfo)
                 If key Is Nothing Then Throw New SoapException("No key decrypts the message.", SoapException.ClientFaultCode)
                 Dim decryptor As New XmlSecurity.EncryptedXml(document)
@@ -246,7 +250,7 @@ Namespace Microsoft.Web.Services
                     tokens.TryGetValue(name.Value, token)
                 Next
                 If TypeOf token Is UsernameToken Then
-                    Dim provider As IPasswordProvider = CType(Activator.CreateInstance(Type.GetType(settings("passwordProvider"), True)), IPasswordProvider)
+                    Dim provider As IPasswordProvider = CreateProvider(Of IPasswordProvider)("passwordProvider")
                     Dim password As String = provider.GetPassword(CType(token, UsernameToken))
                     valid = password IsNot Nothing AndAlso signed.CheckSignature(UsernameToken.Key(password))
                 ElseIf TypeOf token Is X509SecurityToken Then
@@ -264,6 +268,12 @@ Namespace Microsoft.Web.Services
                 context.Attachments.Add(New DimeAttachment(element.GetAttribute("Id"), New MemoryStream(Convert.FromBase64String(element.InnerText))))
             Next
             Return context
+        End Function
+
+        ' Creates the provider whose type web.config names in the microsoft.web.services section.
+        Private Function CreateProvider(Of T)(ByVal name As String) As T
+            Dim settings As Specialized.NameValueCollection = CType(Configuration.ConfigurationManager.GetSection("microsoft.web.services"), Specialized.NameValueCollection)
+            Return CType(Activator.CreateInstance(Type.GetType(settings(name), True)), T)
         End Function
     End Module
 
