@@ -117,21 +117,32 @@ Public Class Transfer
             System.IO.File.Delete(FileName)
         End If
         Dim Writer As System.IO.TextWriter = System.IO.File.CreateText(FileName)
-        Writer.Write(Content)
-        Writer.Close()
+        Try
+            Writer.Write(Content)
+        Finally
+            Writer.Close()
+        End Try
     End Sub
 
     Private Sub SaveAttachedFile(ByVal FileName As String, ByRef att As DimeAttachment)
         Dim buf(CInt(att.Stream.Length) - 1) As Byte
 
-        att.Stream.Read(buf, 0, CInt(att.Stream.Length))
+        Dim Offset As Integer = 0
+        Do While Offset < buf.Length
+            Dim Count As Integer = att.Stream.Read(buf, Offset, buf.Length - Offset)
+            If Count = 0 Then Exit Do
+            Offset += Count
+        Loop
 
         If System.IO.File.Exists(FileName) Then
             System.IO.File.Delete(FileName)
         End If
         Dim Writer As System.IO.FileStream = System.IO.File.OpenWrite(FileName)
-        Writer.Write(buf, 0, buf.Length)
-        Writer.Close()
+        Try
+            Writer.Write(buf, 0, Offset)
+        Finally
+            Writer.Close()
+        End Try
     End Sub
 
 End Class

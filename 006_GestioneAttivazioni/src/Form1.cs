@@ -237,8 +237,9 @@ namespace GestioneAttivazioni
 			// a failed search.
 			this.btnSblocca.Enabled=false;
 			this.lblMessage.Text="";
-			// The panel is shown before the call, so on error or no match it keeps whatever values
-			// it held before.
+			// The labels are cleared before the panel is shown, so on error or no match no earlier
+			// product's values are left on it.
+			this.lblCliente.Text = this.lblIDAttivazione.Text = this.lblCodiceAttivazione.Text = this.lblDataAttivazione.Text = String.Empty;
 			this.panel1.Visible = true;
 
 			try
@@ -249,7 +250,7 @@ namespace GestioneAttivazioni
 				wsattivazione.sCliente oCliente = oW.CercaProdotto(this.tbxCodiceProdotto.Text);
 
 				// A null customer name is read as "product not found"; on this path the labels
-				// from any earlier lookup are left untouched.
+				// stay empty.
 				if (oCliente.Cliente == null)
 				{
 					MessageBox.Show("Nessun prodotto trovato con il codice " + this.tbxCodiceProdotto.Text + "\n" + "Assicurati di aver digitato correttamente il codice", "Errore", MessageBoxButtons.OK, MessageBoxIcon.Warning);

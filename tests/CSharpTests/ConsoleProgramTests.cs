@@ -32,6 +32,7 @@ public class ConsoleProgramTests
     [Theory]
     [InlineData("  42 ", "Il numero è valido, ed è: 42")]
     [InlineData("ciao", "Hai immesso un valore non valido!")]
+    [InlineData("99999999999", "Hai immesso un valore non valido!")]
     public void Part003AcceptsWholeNumbersAndRefusesText(string input, string expected)
     {
         Assert.Equal("Scrivi un numero intero: " + expected, Run("003_part.exe", input, NewFolder()).Trim());

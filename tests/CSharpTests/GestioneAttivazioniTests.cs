@@ -45,6 +45,27 @@ public class GestioneAttivazioniTests
     }
 
     [Fact]
+    public void NotFoundSearchLeavesNoEarlierProductOnThePanel()
+    {
+        using (var form = Search("PRD-001"))
+        {
+            // Closes the "not found" message box once its modal loop runs.
+            var timer = new Timer { Interval = 200 };
+            timer.Tick += (sender, e) =>
+            {
+                foreach (Form open in Application.OpenForms)
+                    if (open != form) { timer.Stop(); open.Close(); return; }
+            };
+            timer.Start();
+            Field<TextBox>(form, "tbxCodiceProdotto").Text = "NO-SUCH";
+            Field<Button>(form, "btnCerca").PerformClick();
+            Assert.Equal("", Field<Label>(form, "lblCliente").Text);
+            Assert.Equal("", Field<Label>(form, "lblIDAttivazione").Text);
+            Assert.Equal("", Field<Label>(form, "lblCodiceAttivazione").Text);
+        }
+    }
+
+    [Fact]
     public void UnknownProductComesBackWithoutCustomer()
     {
         Assert.Null(new WSAttivazione().CercaProdotto("NO-SUCH").Cliente);
