@@ -64,7 +64,7 @@ Public Class Transfer
                 If sig Is Nothing Then
                     Throw New ApplicationException("Missing signature!")
                 End If
-                If (CInt(sig.SignatureOptions) And 16) <> 0 Then
+                If (sig.SignatureOptions And SignatureOptions.IncludeSoapBody) <> 0 Then
                     If TypeOf sig.SecurityToken Is UsernameToken Then
                         Sender = CType(sig.SecurityToken, UsernameToken).Username
                     ElseIf TypeOf sig.SecurityToken Is X509SecurityToken Then

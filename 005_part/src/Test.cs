@@ -22,14 +22,14 @@ class Test {
     BinaryReader r = new BinaryReader(new FileStream("test.dat", FileMode.Open, FileAccess.Read));
     // Reads must follow the write order exactly; BinaryReader has no type markers, so ReadString
     // expects a length prefix followed by UTF-8 bytes.
-    String l = r.ReadString();
-    Console.WriteLine("Ho letto il dato: " + l);
-    double c = r.ReadDouble();
-    Console.WriteLine("Ho letto il dato: " + c);
-    bool z = r.ReadBoolean();
-    Console.WriteLine("Ho letto il dato: " + z);
-    uint x = r.ReadUInt32();
-    Console.WriteLine("Ho letto il dato: " + x);
+    string sRead = r.ReadString();
+    Console.WriteLine("Ho letto il dato: " + sRead);
+    double dRead = r.ReadDouble();
+    Console.WriteLine("Ho letto il dato: " + dRead);
+    bool bRead = r.ReadBoolean();
+    Console.WriteLine("Ho letto il dato: " + bRead);
+    uint uRead = r.ReadUInt32();
+    Console.WriteLine("Ho letto il dato: " + uRead);
     r.Close();
   }
 }
