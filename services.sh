@@ -1,7 +1,8 @@
 #!/bin/sh
 # Starts (start) or stops (stop) the two web services on http://localhost/:
-# /TransferSecureSvc/Transfer.asmx (001) and /wsattivazione/attivazione.asmx (stand-in for 006),
-# with mono-fastcgi-server4 behind nginx-light. Runtime files go to /tmp/transfer-services.
+# /TransferSecureSvc/Transfer.asmx and /wsattivazione/attivazione.asmx (the stand-in that
+# GestioneAttivazioni calls), with mono-fastcgi-server4 behind nginx-light. Runtime files go to
+# /tmp/transfer-services.
 cd "$(dirname "$0")"
 root=$(pwd)
 run=/tmp/transfer-services
@@ -29,7 +30,7 @@ http {
     }
 }
 CONF
-    fastcgi-mono-server4 /applications=/TransferSecureSvc:$root/001_TransferSecureSvc/src,/wsattivazione:$root/stubs/wsattivazione \
+    fastcgi-mono-server4 /applications=/TransferSecureSvc:$root/TransferSecureSvc,/wsattivazione:$root/stubs/wsattivazione \
         /socket=tcp:127.0.0.1:9000 > $run/fastcgi.log 2>&1 &
     echo $! > $run/fastcgi.pid
     nginx -c $run/nginx.conf

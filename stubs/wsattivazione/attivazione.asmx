@@ -1,5 +1,5 @@
 <%@ WebService Language="C#" Class="Attivazione" %>
-// Stand-in for the outside activation web service that 006_GestioneAttivazioni calls
+// Stand-in for the outside activation web service that GestioneAttivazioni calls
 // (wsattivazione/Reference.cs). It keeps its records in App_Data/attivazioni.txt, a copy of
 // attivazioni.txt made by services.sh; one record a line:
 // ID_Attivazione;CodiceProdotto;Cliente;DataAttivazione;CodiceAttivazione

@@ -5,7 +5,7 @@ using Xunit;
 
 public class ConsoleProgramTests
 {
-    // Runs a part's program as a user does, from a working folder of the test's own.
+    // Runs a console program as a user does, from a working folder of the test's own.
     static string Run(string program, string input, string folder)
     {
         var start = new ProcessStartInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, program))
@@ -33,14 +33,14 @@ public class ConsoleProgramTests
     [InlineData("  42 ", "Il numero è valido, ed è: 42")]
     [InlineData("ciao", "Hai immesso un valore non valido!")]
     [InlineData("99999999999", "Hai immesso un valore non valido!")]
-    public void Part003AcceptsWholeNumbersAndRefusesText(string input, string expected)
+    public void ReadIntegerAcceptsWholeNumbersAndRefusesText(string input, string expected)
     {
-        Assert.Equal("Scrivi un numero intero: " + expected, Run("003_part.exe", input, NewFolder()).Trim());
+        Assert.Equal("Scrivi un numero intero: " + expected, Run("ReadInteger.exe", input, NewFolder()).Trim());
     }
 
     [Theory]
-    [InlineData("004_part.exe")]
-    [InlineData("005_part.exe")]
+    [InlineData("BinaryFile.exe")]
+    [InlineData("BinaryFileShort.exe")]
     public void WritesTestDatAndReadsItBack(string program)
     {
         string folder = NewFolder();

@@ -1,4 +1,4 @@
-' Against TransferSecureSvc as services.sh serves it on localhost, through the proxies of 002.
+' Against TransferSecureSvc as services.sh serves it on localhost, through its proxies in TransferSecureClient/TransferSecureSvc.
 ' test.sh makes sender.pfx, a certificate with its key, beside this assembly.
 Public Class TransferTests
     Const Directory As String = "/tmp/TransferSecureSvc/Transfer"
